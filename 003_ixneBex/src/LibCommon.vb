@@ -2142,13 +2142,13 @@ Public Module LibCommon
                             ' The package name is moduleID, an underscore and the next update
                             ' number in three digits. Example: last update 3 gives moduleID &
                             ' "_004", the form getLatestModuleNumber reads back.
-                            updateStatusText = FontIO.getHttpFontPackage(mFont.moduleID & Format((lastUpdate + 1), "_0##"), myUserAppPath)
+                            updateStatusText = FontIO.getHttpFontPackage(mFont.moduleID & Format((lastUpdate + 1), "_0##"), myCommonAppPath)
                         End If
 
                         ' Without getRemoteUpdates, updateStatusText stays empty and no font is
                         ' updated.
                         If (File.Exists(myCommonAppPath & "\" & updateStatusText)) Then
-                            newFontLib = addNewFont(mFont.moduleID, FontIO.DeCompressFile(updateStatusText, myUserAppDataPath, True), False)
+                            newFontLib = addNewFont(mFont.moduleID, FontIO.DeCompressFile(myCommonAppPath & "\" & updateStatusText, myUserAppDataPath, True), False)
 
                             If Not newFontLib Is Nothing Then
                                 result = result & ";" & newFontLib.fontName
@@ -2182,7 +2182,7 @@ Public Module LibCommon
     ''' <param name="lookForModuleName">Modulen vi tittar efter</param>
     ''' <returns>integer</returns>
     ''' <remarks></remarks>
-    Private Function getLatestModuleNumber(ByVal lookForModuleName As String) As Integer
+    Friend Function getLatestModuleNumber(ByVal lookForModuleName As String) As Integer
         getLatestModuleNumber = 0
         Dim lList() As String
         Dim myDTXT As String = ""

@@ -1,0 +1,72 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Points the library's folders at a new temporary folder, copies the installation data there,
+''' clears HKCU\Software\Midanor and keeps message boxes off, as each test needs.
+''' </summary>
+Public Module TestEnvironment
+    Public ReadOnly TestDir As String = AppDomain.CurrentDomain.BaseDirectory
+
+    Public Sub Reset(Optional ByVal officeLanguage As String = "1033")
+        Dim root As String = Path.Combine(Path.GetTempPath(), "midanor-tests", Guid.NewGuid().ToString("N"))
+        myCommonAppPath = root & "\common"
+        myUserAppPath = myCommonAppPath & "\Data"
+        myUserAppDataPath = myUserAppPath
+        myUserTempFolder = root & "\temp"
+        ' Under Mono the CodeBase path that myAppPath is cut from loses its leading slash.
+        myAppPath = TestDir & "\"
+        For Each folder As String In {myUserAppPath, myUserTempFolder}
+            Directory.CreateDirectory(folder)
+        Next
+        For Each dataFile As String In Directory.GetFiles(Path.Combine(TestDir, "MidanorData"))
+            File.Copy(dataFile, myCommonAppPath & "\" & Path.GetFileName(dataFile))
+        Next
+        Registry.CurrentUser.CreateSubKey("Software").Close()
+        If existRegistryKey("Midanor") Then Registry.CurrentUser.DeleteSubKeyTree("Software\Midanor")
+        writeRegistryValue("Midanor\UserSettings", "showMessages", "False")
+        clearVars()
+        officeLanguageID = officeLanguage
+        processValue = 1
+        validApp = False
+        iniGuiTranslator()
+        fontSettings = New MidaNorSettings()
+        fontSettings.readSettings(Nothing, False)
+    End Sub
+
+    ''' <summary>
+    ''' Puts one font in use: DejaVu Sans replaced by DejaVu SansMidanor from 6 to 16 points.
+    ''' </summary>
+    Public Function UseTestFont(Optional ByVal disabled As Boolean = False) As clsFont
+        Dim font As New clsFont()
+        font.moduleID = "EL0001"
+        font.fontName = "DejaVu Sans"
+        font.MidaNorName = "DejaVu SansMidanor"
+        font.MinSize = 6
+        font.MaxSize = 16
+        font.Disabled = disabled
+        mFonts = New clsFonts()
+        mFonts.Add(font)
+        startTime = DateTime.Now
+        whichFonts()
+        Return font
+    End Function
+
+    ''' <summary>Packs the test font into a font archive.</summary>
+    Public Sub PackTestFont(ByVal zipFileName As String)
+        Using zip As New Ionic.Zip.ZipFile()
+            zip.AddFile(Path.Combine(TestDir, "data", "DejaVuSansMidanor.eed"), "")
+            zip.Save(zipFileName)
+        End Using
+    End Sub
+
+    Public Function NamespacesOf(ByVal doc As XmlDocument) As XmlNamespaceManager
+        Dim manager As New XmlNamespaceManager(doc.NameTable)
+        manager.AddNamespace("w", "http://schemas.microsoft.com/office/word/2003/wordml")
+        manager.AddNamespace("wx", "http://schemas.microsoft.com/office/word/2003/auxHint")
+        manager.AddNamespace("v", "urn:schemas-microsoft-com:vml")
+        manager.AddNamespace("w7", "http://schemas.openxmlformats.org/wordprocessingml/2006/main")
+        manager.AddNamespace("pkg", "http://schemas.microsoft.com/office/2006/xmlPackage")
+        manager.AddNamespace("a", "http://schemas.openxmlformats.org/drawingml/2006/main")
+        Return manager
+    End Function
+End Module
