@@ -25,6 +25,7 @@ Public Class clsFont
     ''' </summary>
     Public Sub writeRegistryProperties(ByVal userValues As Boolean, ByVal updateValues As Boolean)
         Dim key As String = REGISTRYKEY & "\" & moduleID
+        writeRegistryValue(key, "moduleID", moduleID)
         writeRegistryValue(key, "fontName", fontName)
         writeRegistryValue(key, "MidaNorName", MidaNorName)
         writeRegistryMultiValue(key, "MidaNorNames", MidaNorNames.ToArray())
@@ -42,11 +43,13 @@ Public Class clsFont
     End Sub
 
     ''' <summary>
-    ''' The entry that writeRegistryProperties wrote; absent values keep their defaults.
+    ''' The entry that writeRegistryProperties wrote; absent values keep their defaults. The id is
+    ''' read from its value, as Mono's registry keeps key names in lower case.
     ''' </summary>
     Public Sub readRegistryProperties(ByVal fontModuleID As String)
         Dim key As String = REGISTRYKEY & "\" & fontModuleID
-        moduleID = fontModuleID
+        moduleID = readRegistryValue(key, "moduleID")
+        If moduleID.Length = 0 Then moduleID = fontModuleID
         fontName = readRegistryValue(key, "fontName")
         MidaNorName = readRegistryValue(key, "MidaNorName")
         Dim names As String() = readRegistryMultiValue(key, "MidaNorNames")
