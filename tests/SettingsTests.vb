@@ -11,7 +11,7 @@ Public Class SettingsTests
         Assert.True(fontSettings.convertTables)
         Assert.True(fontSettings.convertColorToBlack)
         Assert.False(fontSettings.slideText)
-        Assert.True(fontSettings.showMessages)
+        Assert.False(fontSettings.showMessages)
         Assert.True(fontSettings.showButtons)
     End Sub
 

@@ -21,6 +21,7 @@ Public Module TestEnvironment
         For Each dataFile As String In Directory.GetFiles(Path.Combine(TestDir, "MidanorData"))
             File.Copy(dataFile, myCommonAppPath & "\" & Path.GetFileName(dataFile))
         Next
+        File.WriteAllText(myCommonAppPath & "\midanorSettings.xml", File.ReadAllText(myCommonAppPath & "\midanorSettings.xml").Replace("showMessages=""True""", "showMessages=""False"""))
         Registry.CurrentUser.CreateSubKey("Software").Close()
         If existRegistryKey("Midanor") Then Registry.CurrentUser.DeleteSubKeyTree("Software\Midanor")
         writeRegistryValue("Midanor\UserSettings", "showMessages", "False")
@@ -49,6 +50,25 @@ Public Module TestEnvironment
         startTime = DateTime.Now
         whichFonts()
         Return font
+    End Function
+
+    ''' <summary>
+    ''' Runs action and answers every window it opens (message boxes, dialogs) with answer.
+    ''' Returns how many it answered.
+    ''' </summary>
+    Public Function Answering(ByVal answer As Windows.Forms.DialogResult, ByVal action As Action) As Integer
+        Dim answered As New HashSet(Of Windows.Forms.Form)
+        Using timer As New Windows.Forms.Timer() With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       For Each window As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList()
+                                           window.DialogResult = answer
+                                           answered.Add(window)
+                                       Next
+                                   End Sub
+            timer.Start()
+            action()
+        End Using
+        Return answered.Count
     End Function
 
     ''' <summary>Packs the test font into a font archive.</summary>
