@@ -147,4 +147,25 @@ Public Class AddinTests
         Assert.DoesNotContain("Midanor", copy)
         Assert.Contains("DejaVu Sans", copy)
     End Sub
+
+    <Fact>
+    Public Sub ChangedLicenceInTheSettingsDialogRerunsTheBackgroundWork()
+        StartWord("14.0", FLATDOC)
+        Registry.CurrentUser.OpenSubKey("Software\Midanor", True).DeleteValue("lastConfigDate")
+        File.WriteAllText(myUserTempFolder & "\new.lic", "licence")
+        WhileShown(Of dorlaRio.AppSettings)(Sub(dialog)
+                                                 addin.bStartupCompleted = False
+                                                 dialog.setLicenceFile(myUserTempFolder & "\new.lic")
+                                                 dialog.btnOK.PerformClick()
+                                             End Sub, Sub() addin.ActionHandler(New Control("Settings")))
+        Dim waited As Integer = 0
+        While Not addin.bStartupCompleted AndAlso waited < 100
+            Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(100)
+            waited += 1
+        End While
+        Assert.True(addin.bStartupCompleted)
+        Assert.NotEqual("", readRegistryValue("Midanor", "lastConfigDate"))
+        Assert.False(validApp)
+    End Sub
 End Class

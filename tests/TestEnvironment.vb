@@ -71,6 +71,20 @@ Public Module TestEnvironment
         Return answered.Count
     End Function
 
+    ''' <summary>Runs show and, once a dialog of type T is up, hands it to use.</summary>
+    Public Sub WhileShown(Of T As Windows.Forms.Form)(ByVal use As Action(Of T), ByVal show As Action)
+        Using timer As New Windows.Forms.Timer() With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       For Each dialog As T In Windows.Forms.Application.OpenForms.OfType(Of T)().ToList()
+                                           timer.Stop()
+                                           use(dialog)
+                                       Next
+                                   End Sub
+            timer.Start()
+            show()
+        End Using
+    End Sub
+
     ''' <summary>Packs the test font into a font archive.</summary>
     Public Sub PackTestFont(ByVal zipFileName As String)
         Using zip As New Ionic.Zip.ZipFile()

@@ -80,8 +80,8 @@ Public Class WordHost
         Dim loadImage As String = customUI.DocumentElement.GetAttribute("loadImage")
         For Each group As XmlElement In Nodes("//*[local-name()='group']", customUI)
             If Not CBool(Ask(group, "visible", True)) Then Continue For
-            Dim box As New GroupBox() With {.Text = CStr(Ask(group, "label", group.GetAttribute("id"))), .AutoSize = True}
-            Dim row As New FlowLayoutPanel() With {.Dock = DockStyle.Fill, .AutoSize = True}
+            Dim box As New GroupBox() With {.Text = CStr(Ask(group, "label", group.GetAttribute("id"))), .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
+            Dim row As New FlowLayoutPanel() With {.Location = New Drawing.Point(6, 18), .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
             box.Controls.Add(row)
             For Each element As XmlElement In Nodes("*[local-name()='button']", group)
                 If Not CBool(Ask(element, "visible", True)) Then Continue For
