@@ -4,7 +4,6 @@
 ''' </summary>
 Public Class clsIniFile
     Private xmlDoc As XmlDocument = Nothing
-    Private cFileName As String = ""
 
     ''' <summary>
     ''' Loads the file. With createIfMissing an absent file starts as an empty ROOT; otherwise an
@@ -12,7 +11,6 @@ Public Class clsIniFile
     ''' </summary>
     Public Function SetFileName(ByVal fileName As String, ByVal createIfMissing As Boolean) As Boolean
         xmlDoc = Nothing
-        cFileName = fileName
         Try
             Dim newDoc As New XmlDocument()
             If File.Exists(fileName) Then
@@ -31,12 +29,6 @@ Public Class clsIniFile
     Public ReadOnly Property fileSet As Boolean
         Get
             Return Not xmlDoc Is Nothing
-        End Get
-    End Property
-
-    Public ReadOnly Property fileName As String
-        Get
-            Return cFileName
         End Get
     End Property
 

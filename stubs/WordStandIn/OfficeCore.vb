@@ -7,7 +7,7 @@ Namespace Microsoft.Office.Core
     End Enum
 
     Public Interface _CommandBars
-        Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Position As Object = Nothing, Optional ByVal MenuBar As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBar
+        Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBar
         Function GetLabelMso(ByVal idMso As String) As String
         Function GetScreentipMso(ByVal idMso As String) As String
         Function GetSupertipMso(ByVal idMso As String) As String
@@ -36,7 +36,7 @@ Namespace Microsoft.Office.Core
             runBuiltIn = builtInCommand
         End Sub
 
-        Public Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Position As Object = Nothing, Optional ByVal MenuBar As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBar Implements _CommandBars.Add
+        Public Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBar Implements _CommandBars.Add
             Dim bar As New CommandBar() With {.Name = CStr(Name)}
             bars.Add(bar)
             Return bar
@@ -79,7 +79,7 @@ Namespace Microsoft.Office.Core
 
         Private ReadOnly buttons As New List(Of CommandBarButton)
 
-        Public Function Add(Optional ByVal Type As MsoControlType = MsoControlType.msoControlButton, Optional ByVal Id As Object = Nothing, Optional ByVal Parameter As Object = Nothing, Optional ByVal Before As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBarButton
+        Public Function Add(Optional ByVal Type As MsoControlType = MsoControlType.msoControlButton, Optional ByVal Temporary As Object = Nothing) As CommandBarButton
             Dim button As New CommandBarButton()
             buttons.Add(button)
             Return button

@@ -4,17 +4,14 @@
 Namespace Interop.Word
     Public Enum WdDocumentKind
         wdDocumentNotSpecified = 0
-        wdDocumentLetter = 1
         wdDocumentEmail = 2
     End Enum
 
     Public Enum WdEnableCancelKey
-        wdCancelDisabled = 0
         wdCancelInterrupt = 1
     End Enum
 
     Public Enum WdWordDialog
-        wdDialogFilePrint = 88
         wdDialogFilePrintSetup = 97
     End Enum
 
@@ -171,7 +168,7 @@ Namespace Interop.Word
         ''' <summary>Puts the document first; the list names each document once.</summary>
         Friend Sub Add(ByVal doc As Document)
             files.RemoveAll(Function(f) f.Name.Equals(doc.Name, StringComparison.OrdinalIgnoreCase))
-            files.Insert(0, New RecentFile() With {.Name = doc.Name, .Path = doc.FullName, .Owner = Me})
+            files.Insert(0, New RecentFile() With {.Name = doc.Name, .Owner = Me})
         End Sub
 
         Friend Sub Remove(ByVal file As RecentFile)
@@ -181,7 +178,6 @@ Namespace Interop.Word
 
     Public Class RecentFile
         Public Property Name As String
-        Public Property Path As String
         Friend Owner As RecentFiles
 
         Public Sub Delete()
