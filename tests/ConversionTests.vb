@@ -14,14 +14,7 @@ Public Class ConversionTests
         "</w:body></w:wordDocument>"
 
     Private Function Convert2003(ByVal printPictures As Integer, Optional ByVal disabled As Boolean = False) As XmlDocument
-        TestEnvironment.Reset()
-        UseTestFont(disabled)
-        fontSettings.printPictures = printPictures
-        fontSettings.convertTables = True
-        fontSettings.convertColorToBlack = True
-        Dim doc As New XmlDocument()
-        doc.LoadXml(processXML(W2003, ""))
-        Return doc
+        Return Converted(Function() processXML(W2003, ""), printPictures, disabled)
     End Function
 
     Private Function RunFont(ByVal doc As XmlDocument, ByVal text As String) As String

@@ -29,14 +29,7 @@ Public Class FlatXmlTests
         "</pkg:package>"
 
     Private Function Convert(ByVal printPictures As Integer) As XmlDocument
-        TestEnvironment.Reset()
-        UseTestFont()
-        fontSettings.printPictures = printPictures
-        fontSettings.convertTables = True
-        fontSettings.convertColorToBlack = True
-        Dim doc As New XmlDocument()
-        doc.LoadXml(processXML2007(Package, ""))
-        Return doc
+        Return Converted(Function() processXML2007(Package, ""), printPictures)
     End Function
 
     Private Function Ascii(ByVal doc As XmlDocument, ByVal text As String) As String

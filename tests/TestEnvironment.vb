@@ -85,6 +85,21 @@ Public Module TestEnvironment
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The document that convert returns with the test font in use, tables greyed, colour to
+    ''' black and the given picture setting.
+    ''' </summary>
+    Public Function Converted(ByVal convert As Func(Of String), ByVal printPictures As Integer, Optional ByVal disabled As Boolean = False) As XmlDocument
+        Reset()
+        UseTestFont(disabled)
+        fontSettings.printPictures = printPictures
+        fontSettings.convertTables = True
+        fontSettings.convertColorToBlack = True
+        Dim doc As New XmlDocument()
+        doc.LoadXml(convert())
+        Return doc
+    End Function
+
     ''' <summary>Packs the test font into a font archive.</summary>
     Public Sub PackTestFont(ByVal zipFileName As String)
         Using zip As New Ionic.Zip.ZipFile()
