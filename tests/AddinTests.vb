@@ -153,11 +153,19 @@ Public Class AddinTests
         StartWord("14.0", FLATDOC)
         Registry.CurrentUser.OpenSubKey("Software\Midanor", True).DeleteValue("lastConfigDate")
         File.WriteAllText(myUserTempFolder & "\new.lic", "licence")
-        WhileShown(Of dorlaRio.AppSettings)(Sub(dialog)
-                                                 addin.bStartupCompleted = False
-                                                 dialog.setLicenceFile(myUserTempFolder & "\new.lic")
-                                                 dialog.btnOK.PerformClick()
-                                             End Sub, Sub() addin.ActionHandler(New Control("Settings")))
+        ' Mono's WinForms context posts to the thread that first used it, which need not be this
+        ' test's thread, so the worker reports back through a plain context here.
+        Windows.Forms.WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Try
+            WhileShown(Of dorlaRio.AppSettings)(Sub(dialog)
+                                                     addin.bStartupCompleted = False
+                                                     dialog.setLicenceFile(myUserTempFolder & "\new.lic")
+                                                     dialog.btnOK.PerformClick()
+                                                 End Sub, Sub() addin.ActionHandler(New Control("Settings")))
+        Finally
+            Windows.Forms.WindowsFormsSynchronizationContext.AutoInstall = True
+        End Try
         Dim waited As Integer = 0
         While Not addin.bStartupCompleted AndAlso waited < 100
             Windows.Forms.Application.DoEvents()
