@@ -166,9 +166,14 @@ Public Class AddinTests
         Finally
             Windows.Forms.WindowsFormsSynchronizationContext.AutoInstall = True
         End Try
+        ' Mono 6.8 at times misses waking its finalizer thread for the worker's
+        ' GC.WaitForPendingFinalizers; a thread that ends wakes it again.
         Dim waited As Integer = 0
         While Not addin.bStartupCompleted AndAlso waited < 100
             Windows.Forms.Application.DoEvents()
+            Dim wakeFinalizer As New Threading.Thread(Sub() Return)
+            wakeFinalizer.Start()
+            wakeFinalizer.Join()
             Threading.Thread.Sleep(100)
             waited += 1
         End While
