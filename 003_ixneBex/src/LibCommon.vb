@@ -48,12 +48,12 @@ Public Module LibCommon
 
     ' Remove fonts
     Private Declare Function RemoveFontResource Lib "gdi32" Alias "RemoveFontResourceA" (ByVal lpFileName As String) As Long
-    Private Declare Function RemoveFontResourceEx Lib "gdi32" Alias "RemoveFontResourceExA" (ByVal lpcstr As String, ByVal dword As Long, ByVal dv As Long) As Long
+    Friend Declare Function RemoveFontResourceEx Lib "gdi32" Alias "RemoveFontResourceExA" (ByVal lpcstr As String, ByVal dword As Long, ByVal dv As Long) As Long
     ' Notify all windows that a font has been removed from the
     ' system. Uses the SendMessage API and the constants defined
     ' below to do this.
     Private Const FR_PRIVATE = &H10
-    Private Const FR_NOT_ENUM = &H20
+    Friend Const FR_NOT_ENUM = &H20
     ' See SDK documentation
     Private Const HWND_BROADCAST = &HFFFF
     ' See SDK documentation

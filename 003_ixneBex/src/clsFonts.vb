@@ -7,8 +7,6 @@ Public Class clsFonts
     Implements IEnumerable(Of clsFont)
 
     Private Declare Function AddFontResourceEx Lib "gdi32" Alias "AddFontResourceExA" (ByVal lpcstr As String, ByVal dword As Long, ByVal dv As Long) As Long
-    Private Declare Function RemoveFontResourceEx Lib "gdi32" Alias "RemoveFontResourceExA" (ByVal lpcstr As String, ByVal dword As Long, ByVal dv As Long) As Long
-    Private Const FR_NOT_ENUM = &H20
 
     Private fonts As New List(Of clsFont)
     Public maxFonts As Integer = 0
