@@ -6,14 +6,6 @@ Public Class AddinTests
     Private app As Interop.Word.Application
     Private addin As dorlaRio.Connect
 
-    Private Class Control
-        Implements IRibbonControl
-        Public ReadOnly Property Id As String Implements IRibbonControl.Id
-        Public Sub New(ByVal controlId As String)
-            Id = controlId
-        End Sub
-    End Class
-
     ''' <summary>Opens the document in a hidden Word of that version and starts the add-in as Word does.</summary>
     Private Sub StartWord(ByVal version As String, ByVal document As String, Optional ByVal overwriteDefault As Boolean = False)
         TestEnvironment.Reset()
@@ -67,12 +59,12 @@ Public Class AddinTests
     <Fact>
     Public Sub RibbonTextsComeFromTheDictionaryOrTheId()
         StartWord("14.0", FLATDOC)
-        Assert.Equal("Eco Print", addin.getLabel(New Control("Print")))
-        Assert.Equal("Prints the document with ink-saving fonts", addin.getScreenTip(New Control("Print")))
-        Assert.Equal("Unknown", addin.getLabel(New Control("Unknown")))
-        Assert.Equal("Print", addin.getLabel2(New Control("ecoFilePrint")))
-        Assert.False(addin.getGroupVisibility(New Control("Midanor")))
-        Assert.True(addin.getVisibility(New Control("Settings")))
+        Assert.Equal("Eco Print", addin.getLabel(New RibbonControl("Print")))
+        Assert.Equal("Prints the document with ink-saving fonts", addin.getScreenTip(New RibbonControl("Print")))
+        Assert.Equal("Unknown", addin.getLabel(New RibbonControl("Unknown")))
+        Assert.Equal("Print", addin.getLabel2(New RibbonControl("ecoFilePrint")))
+        Assert.False(addin.getGroupVisibility(New RibbonControl("Midanor")))
+        Assert.True(addin.getVisibility(New RibbonControl("Settings")))
         Assert.Null(addin.LoadRibbonImage("Print"))
     End Sub
 
@@ -82,7 +74,7 @@ Public Class AddinTests
     Public Sub EcoPrintPrintsAConvertedCopyAndCleansUp(ByVal version As String, ByVal document As String)
         StartWord(version, document)
         GrantLicenceAndFonts()
-        addin.ActionHandler(New Control("Print"))
+        addin.ActionHandler(New RibbonControl("Print"))
         Assert.Contains("DejaVu SansMidanor", Assert.Single(Printed()))
         Assert.Empty(Directory.GetFiles(myUserTempFolder, "*.xml").Where(Function(f) Not f.EndsWith("document.xml")))
         Assert.Empty(Directory.GetFiles(myUserAppPath))
@@ -107,9 +99,9 @@ Public Class AddinTests
     Public Sub PrintWithDialogPrintsOnlyAfterOK()
         StartWord("14.0", FLATDOC)
         GrantLicenceAndFonts()
-        Assert.Equal(1, Answering(Windows.Forms.DialogResult.Cancel, Sub() addin.ActionHandler(New Control("PrintWithDialog"))))
+        Assert.Equal(1, Answering(Windows.Forms.DialogResult.Cancel, Sub() addin.ActionHandler(New RibbonControl("PrintWithDialog"))))
         Assert.Empty(Printed())
-        Assert.Equal(1, Answering(Windows.Forms.DialogResult.OK, Sub() addin.ActionHandler(New Control("PrintWithDialog"))))
+        Assert.Equal(1, Answering(Windows.Forms.DialogResult.OK, Sub() addin.ActionHandler(New RibbonControl("PrintWithDialog"))))
         Assert.Single(Printed())
     End Sub
 
@@ -118,7 +110,7 @@ Public Class AddinTests
         StartWord("14.0", FLATDOC)
         GrantLicenceAndFonts()
         mFonts.clearCollection()
-        addin.ActionHandler(New Control("Print"))
+        addin.ActionHandler(New RibbonControl("Print"))
         Assert.Empty(Printed())
     End Sub
 
@@ -129,7 +121,7 @@ Public Class AddinTests
         StartWord("14.0", FLATDOC, overwriteDefault)
         GrantLicenceAndFonts()
         Dim cancelDefault As Boolean = False
-        addin.CommandHandler(New Control("FilePrintQuick"), cancelDefault)
+        addin.CommandHandler(New RibbonControl("FilePrintQuick"), cancelDefault)
         Assert.Equal(overwriteDefault, cancelDefault)
         If printedFont Is Nothing Then
             Assert.Empty(Printed())
@@ -142,7 +134,7 @@ Public Class AddinTests
     Public Sub EcoControlsForwardToWordsOwnCommands()
         StartWord("14.0", FLATDOC)
         GrantLicenceAndFonts()
-        addin.ActionHandler(New Control("ecoFilePrintQuick"))
+        addin.ActionHandler(New RibbonControl("ecoFilePrintQuick"))
         Dim copy As String = Assert.Single(Printed())
         Assert.DoesNotContain("Midanor", copy)
         Assert.Contains("DejaVu Sans", copy)
@@ -162,7 +154,7 @@ Public Class AddinTests
                                                      addin.bStartupCompleted = False
                                                      dialog.setLicenceFile(myUserTempFolder & "\new.lic")
                                                      dialog.btnOK.PerformClick()
-                                                 End Sub, Sub() addin.ActionHandler(New Control("Settings")))
+                                                 End Sub, Sub() addin.ActionHandler(New RibbonControl("Settings")))
         Finally
             Windows.Forms.WindowsFormsSynchronizationContext.AutoInstall = True
         End Try

@@ -137,16 +137,6 @@ Public Class WordHost
         MyBase.OnFormClosing(e)
     End Sub
 
-    Private Class RibbonControl
-        Implements IRibbonControl
-
-        Public ReadOnly Property Id As String Implements IRibbonControl.Id
-
-        Public Sub New(ByVal controlId As String)
-            Id = controlId
-        End Sub
-    End Class
-
     ''' <summary>The ribbon handed to onLoad: Invalidate asks the callbacks again on the window's thread.</summary>
     Private Class RibbonUI
         Implements IRibbonUI

@@ -120,4 +120,15 @@ Namespace Microsoft.Office.Core
     Public Interface IRibbonControl
         ReadOnly Property Id As String
     End Interface
+
+    ''' <summary>The control that the host hands to the ribbon callbacks.</summary>
+    Public Class RibbonControl
+        Implements IRibbonControl
+
+        Public ReadOnly Property Id As String Implements IRibbonControl.Id
+
+        Public Sub New(ByVal controlId As String)
+            Id = controlId
+        End Sub
+    End Class
 End Namespace
