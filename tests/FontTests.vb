@@ -9,7 +9,6 @@ Public Class FontTests
         font.updateNr = CStr(updateNr)
         font.writeRegistryProperties(True, True)
         fontSettings.readSettings(Nothing, False)
-        whichFonts()
     End Sub
 
     Private Function RegisteredUpdate() As String
@@ -92,7 +91,7 @@ Public Class FontTests
         For n As Integer = 1 To 6
             mFonts.Add(New clsFont() With {.moduleID = "EL000" & n})
         Next
-        Assert.Empty(mFonts)
+        Assert.Equal(6, mFonts.ToList().Count)
         startTime = DateTime.Now.AddMinutes(-25)
         processValue = 2
         whichFonts()

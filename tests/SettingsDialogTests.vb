@@ -8,7 +8,6 @@ Public Class SettingsDialogTests
         Dim font As clsFont = UseTestFont()
         font.writeRegistryProperties(True, False)
         fontSettings.readSettings(Nothing, False)
-        whichFonts()
     End Sub
 
     Private Function FontSizes(ByVal dialog As dorlaRio.AppSettings) As List(Of Windows.Forms.NumericUpDown)

@@ -48,7 +48,6 @@ Public Module TestEnvironment
         mFonts = New clsFonts()
         mFonts.Add(font)
         startTime = DateTime.Now
-        whichFonts()
         Return font
     End Function
 

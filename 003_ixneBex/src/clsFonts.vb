@@ -1,7 +1,7 @@
 ''' <summary>
-''' The eco fonts of the user. For Each hands out only the first maxFonts of them, the number the
-''' trial leaves in use (see whichFonts), so a new collection hands out none until whichFonts has
-''' run; Count is always the full number.
+''' The eco fonts of the user. For Each hands out all of them until whichFonts sets maxFonts, the
+''' number the trial leaves in use, and from then on only the first maxFonts; Count is always the
+''' full number.
 ''' </summary>
 Public Class clsFonts
     Implements IEnumerable(Of clsFont)
@@ -9,7 +9,7 @@ Public Class clsFonts
     Private Declare Function AddFontResourceEx Lib "gdi32" Alias "AddFontResourceExA" (ByVal lpcstr As String, ByVal dword As Long, ByVal dv As Long) As Long
 
     Private fonts As New List(Of clsFont)
-    Public maxFonts As Integer = 0
+    Public maxFonts As Integer = Integer.MaxValue
 
     Public ReadOnly Property Count As Integer
         Get
