@@ -28,6 +28,16 @@ Public Class WordHost
         ' Word connects the add-in before it shows any window.
         CType(addin, IDTExtensibility2).OnConnection(app, ext_ConnectMode.ext_cm_Startup, New COMAddIn(), custom)
         CType(addin, IDTExtensibility2).OnStartupComplete(custom)
+        ' Under Mono two threads can't draw text at once, and the add-in's start-up work can show a
+        ' message on its own thread: the window comes once that work has brought Word to the front.
+        While Not app.Activated.WaitOne(100)
+            System.Windows.Forms.Application.DoEvents()
+            ' Mono 6.8 at times misses waking its finalizer thread for the work's
+            ' GC.WaitForPendingFinalizers; a thread that ends wakes it again.
+            Dim wakeFinalizer As New Threading.Thread(Sub() Return)
+            wakeFinalizer.Start()
+            wakeFinalizer.Join()
+        End While
         System.Windows.Forms.Application.Run(New WordHost(app, addin))
     End Sub
 

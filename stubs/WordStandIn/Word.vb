@@ -41,8 +41,12 @@ Namespace Interop.Word
             End Get
         End Property
 
+        ''' <summary>Set once something has brought Word to the front.</summary>
+        Public ReadOnly Property Activated As New Threading.ManualResetEvent(False)
+
         ''' <summary>Brings Word to the front; the stand-in's window stays as it is.</summary>
         Public Sub Activate()
+            Activated.Set()
         End Sub
 
         ''' <summary>Word's own commands: the two print commands print the active document.</summary>
