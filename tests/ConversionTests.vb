@@ -66,4 +66,12 @@ Public Class ConversionTests
         Assert.Null(imagedata.Attributes("bilevel"))
         Assert.Equal("#4C4C4C", doc.SelectSingleNode("//v:shape/@fillcolor", ns).Value)
     End Sub
+
+    <Fact>
+    Public Sub ParagraphWithoutRunFormattingGetsItInsideTheRun()
+        Dim doc As XmlDocument = Converted(Function() "<w:p xmlns:w='http://schemas.microsoft.com/office/word/2003/wordml'><w:r><w:t>x</w:t></w:r></w:p>", 0)
+        nsmgr = NamespacesOf(doc)
+        Dim paragraph As New clsParNode(doc.DocumentElement)
+        Assert.Equal("auto", doc.SelectSingleNode("/w:p/w:r/w:rPr/w:color/@w:val", nsmgr).Value)
+    End Sub
 End Class

@@ -47,8 +47,8 @@ Public Module LibCommon
     Private Declare Unicode Function GetLocaleInfo Lib "kernel32" Alias "GetLocaleInfoW" (ByVal Locale As Integer, ByVal LCType As Integer, ByVal lpLCData As StringBuilder, ByVal cchData As Integer) As Integer
 
     ' Remove fonts
-    Private Declare Function RemoveFontResource Lib "gdi32" Alias "RemoveFontResourceA" (ByVal lpFileName As String) As Long
-    Friend Declare Function RemoveFontResourceEx Lib "gdi32" Alias "RemoveFontResourceExA" (ByVal lpcstr As String, ByVal dword As Long, ByVal dv As Long) As Long
+    Private Declare Function RemoveFontResource Lib "gdi32" Alias "RemoveFontResourceA" (ByVal lpFileName As String) As Integer
+    Friend Declare Function RemoveFontResourceEx Lib "gdi32" Alias "RemoveFontResourceExA" (ByVal lpcstr As String, ByVal dword As Integer, ByVal dv As IntPtr) As Integer
     ' Notify all windows that a font has been removed from the
     ' system. Uses the SendMessage API and the constants defined
     ' below to do this.
@@ -58,10 +58,10 @@ Public Module LibCommon
     Private Const HWND_BROADCAST = &HFFFF
     ' See SDK documentation
     Private Const WM_FONTCHANGE = &H1D
-    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Long, ByVal wMsg As Long, ByVal wParam As Long, ByVal lParam As Long) As Long
-    Private Declare Function LockWindowUpdate Lib "user32" Alias "LockWindowUpdate" (ByVal hwndLock As Long) As Long
+    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+    Private Declare Function LockWindowUpdate Lib "user32" Alias "LockWindowUpdate" (ByVal hwndLock As IntPtr) As Integer
 
-    Private Declare Function GetActiveWindow Lib "user32.dll" Alias "GetActiveWindow" () As Long
+    Private Declare Function GetActiveWindow Lib "user32.dll" Alias "GetActiveWindow" () As IntPtr
     ''' <summary>
     ''' Both data paths lie under the common application data folder shared by all users; only
     ''' myUserTempFolder is per user.
@@ -179,6 +179,8 @@ Public Module LibCommon
                                 newBmp.MakeTransparent()
                                 Dim imageStream As New MemoryStream()
                                 newBmp.Save(imageStream, System.Drawing.Imaging.ImageFormat.Png)
+                                newG.Dispose()
+                                newBmp.Dispose()
                                 xNode3.InnerText = Convert.ToBase64String(imageStream.ToArray())
                             End If
                         Else
@@ -193,6 +195,7 @@ Public Module LibCommon
                                     Dim orgImage As Image = Image.FromStream(ms)
                                     width = orgImage.Width
                                     height = orgImage.Height
+                                    orgImage.Dispose()
                                 Catch ex As Exception
                                     width = 500
                                     height = 500
@@ -208,6 +211,8 @@ Public Module LibCommon
                                 newBmp.MakeTransparent()
                                 imageStream = New MemoryStream()
                                 newBmp.Save(imageStream, System.Drawing.Imaging.ImageFormat.Png)
+                                newG.Dispose()
+                                newBmp.Dispose()
                                 xNode2.InnerText = Convert.ToBase64String(imageStream.ToArray())
                             End If
                         End If
@@ -236,13 +241,13 @@ Public Module LibCommon
                 ' The shapetype definitions go only after every shape has lost its type attribute,
                 ' so nothing still points at a removed definition.
                 xNodeList = xNode.SelectNodes(".//v:shapetype", nsmgr)
-                For Each pXNode As XmlNode In xNodeList
+                For Each pXNode As XmlNode In xNodeList.Cast(Of XmlNode)().ToList()
                     pXNode.ParentNode.RemoveChild(pXNode)
                 Next
             ElseIf fontSettings.printPictures = 1 And fontSettings.slideText Then
                 ' ta bort alla picts
                 xNodeList = xNode.SelectNodes(".//w:pict", nsmgr)
-                For Each pXNode As XmlNode In xNodeList
+                For Each pXNode As XmlNode In xNodeList.Cast(Of XmlNode)().ToList()
                     pXNode.ParentNode.RemoveChild(pXNode)
                 Next
             ElseIf fontSettings.printPictures = 2 Then
@@ -308,12 +313,13 @@ Public Module LibCommon
             SW.Close()
             If Not String.IsNullOrEmpty(xmlFileName) Then oXMLDOC.Save(xmlFileName)
             Return Builder.ToString()
-        Catch
+        Catch ex As Exception
+            MessageBox.Show(ex.Message & Environment.NewLine & Environment.NewLine & ex.StackTrace, MSGTITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             oXMLDOC = Nothing
         End Try
-        ' Reached only when an exception was swallowed above, so callers receive Nothing without a
-        ' message.
+        ' Reached only when an exception was shown above, so callers receive Nothing as no converted
+        ' document.
         Return Nothing
     End Function
     ''' <summary>
@@ -430,6 +436,7 @@ Public Module LibCommon
                             Dim orgImage As Image = Image.FromStream(ms)
                             width = orgImage.Width
                             height = orgImage.Height
+                            orgImage.Dispose()
                         Catch ex As Exception
                             width = 500
                             height = 500
@@ -445,6 +452,8 @@ Public Module LibCommon
                         newBmp.MakeTransparent()
                         imageStream = New MemoryStream()
                         newBmp.Save(imageStream, System.Drawing.Imaging.ImageFormat.Png)
+                        newG.Dispose()
+                        newBmp.Dispose()
                         ' Only the Base64 content of the part changes; the part keeps its name and
                         ' attributes.
                         xNode2.InnerText = Convert.ToBase64String(imageStream.ToArray())
@@ -929,12 +938,12 @@ Public Module LibCommon
                 xAttr.Value = "f"
                 pXNode.Attributes.Append(xAttr)
             Next
-            For Each pXNode As XmlNode In partNode.SelectNodes(".//v:shapetype", nsmgr)
+            For Each pXNode As XmlNode In partNode.SelectNodes(".//v:shapetype", nsmgr).Cast(Of XmlNode)().ToList()
                 pXNode.ParentNode.RemoveChild(pXNode)
             Next
         ElseIf fontSettings.printPictures = 1 And fontSettings.slideText Then
             ' ta bort alla picts
-            For Each pXNode As XmlNode In partNode.SelectNodes(".//w:pict | .//w:drawing", nsmgr)
+            For Each pXNode As XmlNode In partNode.SelectNodes(".//w:pict | .//w:drawing", nsmgr).Cast(Of XmlNode)().ToList()
                 pXNode.ParentNode.RemoveChild(pXNode)
             Next
         ElseIf fontSettings.printPictures = 2 Then
@@ -960,7 +969,7 @@ Public Module LibCommon
             For Each pXNode As XmlNode In partNode.SelectNodes(".//v:imagedata", nsmgr)
                 ' Any earlier grayscale or bilevel is removed so the element carries a single
                 ' grayscale flag.
-                For Each cAttr As XmlAttribute In pXNode.SelectNodes("@grayscale | @bilevel", nsmgr)
+                For Each cAttr As XmlAttribute In pXNode.SelectNodes("@grayscale | @bilevel", nsmgr).Cast(Of XmlAttribute)().ToList()
                     pXNode.Attributes.Remove(cAttr)
                 Next
                 Dim xGrayScaleAttr As XmlAttribute
@@ -972,7 +981,7 @@ Public Module LibCommon
             For Each pXNode As XmlNode In partNode.SelectNodes(".//a:blip", nsmgr)
                 ' Colour effects already on the picture are removed first, so the blip ends with a
                 ' single a:grayscl and no other recolouring.
-                For Each cNode As XmlNode In pXNode.SelectNodes("a:duotone | a:lum | a:biLevel | a:grayscl", nsmgr)
+                For Each cNode As XmlNode In pXNode.SelectNodes("a:duotone | a:lum | a:biLevel | a:grayscl", nsmgr).Cast(Of XmlNode)().ToList()
                     cNode.ParentNode.RemoveChild(cNode)
                 Next
                 pXNode.AppendChild(oXMLDOC.CreateElement("a:grayscl", nsmgr.LookupNamespace("a")))
@@ -993,7 +1002,7 @@ Public Module LibCommon
 
             ' Theme colour attributes are removed so the greyed hex values above are the only
             ' colour source left on table elements.
-            For Each pXNode As XmlAttribute In partNode.SelectNodes(".//w:tbl//@w:themeColor | .//w:tbl//@w:themeColorTint | .//w:tbl//@w:themeColorShade | .//w:tbl//@w:themeFill | .//w:tbl//@w:themeFillTint | .//w:tbl//@w:themeFillShade", nsmgr)
+            For Each pXNode As XmlAttribute In partNode.SelectNodes(".//w:tbl//@w:themeColor | .//w:tbl//@w:themeColorTint | .//w:tbl//@w:themeColorShade | .//w:tbl//@w:themeFill | .//w:tbl//@w:themeFillTint | .//w:tbl//@w:themeFillShade", nsmgr).Cast(Of XmlAttribute)().ToList()
                 pXNode.OwnerElement.Attributes.Remove(pXNode)
             Next
         End If
@@ -1110,8 +1119,9 @@ Public Module LibCommon
     Private Function getNormalStyle() As Boolean
         If Not oXMLDOC Is Nothing Then
             Dim xNode As XmlNode
-            ' The style is found by its display name "Normal", not by its id. The result tests the
-            ' module-level normalStyle, which this method sets but never clears.
+            ' The style is found by its display name "Normal", not by its id. The module-level
+            ' normalStyle is cleared first, so a document without one never reuses the last one's.
+            normalStyle = Nothing
             xNode = oXMLDOC.SelectSingleNode("//w:styles/w:style/w:name[@w:val='Normal']", nsmgr)
             If Not xNode Is Nothing Then
                 normalStyle = New clsStyle(xNode.ParentNode)
@@ -1153,7 +1163,7 @@ Public Module LibCommon
             For Each fName As String In Directory.GetFiles(myUserAppDataPath, "*.eed")
                 ' RemoveFontResourceEx must get the same flags the font was added with, here
                 ' FR_NOT_ENUM.
-                result = RemoveFontResourceEx(fName, FR_NOT_ENUM, 0)
+                result = RemoveFontResourceEx(fName, FR_NOT_ENUM, IntPtr.Zero)
                 If result = 0 And uninstallAllFonts Then uninstallAllFonts = False
             Next
         Catch ex As Exception
@@ -1869,9 +1879,9 @@ Public Module LibCommon
         ' LockWindowUpdate locks at most one window at a time, and passing 0 releases the current
         ' lock.
         If unlock Then
-            LockWindowUpdate(0)
+            LockWindowUpdate(IntPtr.Zero)
         Else
-            Dim whnd As Long = GetActiveWindow()
+            Dim whnd As IntPtr = GetActiveWindow()
             LockWindowUpdate(whnd)
         End If
 
@@ -2094,6 +2104,7 @@ Public Module LibCommon
         For i As Integer = 0 To registryKeys.Length - 1
             registryChild = registryHistory.OpenSubKey(registryKeys.GetValue(i), True)
             If registryChild Is Nothing Then registryChild = registryHistory.CreateSubKey(registryKeys.GetValue(i), RegistryKeyPermissionCheck.ReadWriteSubTree)
+            registryHistory.Close()
             registryHistory = registryChild
         Next
 
@@ -2218,6 +2229,7 @@ Public Module LibCommon
                 'Bestäm namnet på originalet typsnitt
                 Dim fNames As Collection = New Collection
                 Dim cPFC As New System.Drawing.Text.PrivateFontCollection
+                Dim fdata As IntPtr = IntPtr.Zero
 
                 Dim newFont2 As clsFont = New clsFont()
                 newFont2.Parent = mFonts
@@ -2231,15 +2243,13 @@ Public Module LibCommon
                         ' existing file is still recorded in MidaNorNames.
                         If cPFC.Families.Length = 0 Then
                             Dim fs = New FileStream(myUserAppDataPath & "\" & fName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                            Dim fdata As IntPtr = Marshal.AllocCoTaskMem(CInt(fs.Length))
+                            fdata = Marshal.AllocCoTaskMem(CInt(fs.Length))
                             Dim fontdata As Byte() = New Byte(CInt(fs.Length)) {}
                             fs.Read(fontdata, 0, CInt(fs.Length))
                             Marshal.Copy(fontdata, 0, fdata, CInt(fs.Length))
                             cPFC.AddMemoryFont(fdata, CInt(fs.Length))
                             fs.Close()
-                            Marshal.FreeCoTaskMem(fdata)
                             fs = Nothing
-                            fdata = Nothing
                             fontdata = Nothing
                         End If
                         newFont2.MidaNorNames.Add(fName)
@@ -2258,6 +2268,8 @@ Public Module LibCommon
                     newFont = newFont2
                 End If
                 cPFC.Dispose()
+                ' The font memory must stay valid as long as the collection that reads it.
+                Marshal.FreeCoTaskMem(fdata)
             End If
         End If
         Return newFont

@@ -6,7 +6,7 @@
 Public Class clsFonts
     Implements IEnumerable(Of clsFont)
 
-    Private Declare Function AddFontResourceEx Lib "gdi32" Alias "AddFontResourceExA" (ByVal lpcstr As String, ByVal dword As Long, ByVal dv As Long) As Long
+    Private Declare Function AddFontResourceEx Lib "gdi32" Alias "AddFontResourceExA" (ByVal lpcstr As String, ByVal dword As Integer, ByVal dv As IntPtr) As Integer
 
     Private fonts As New List(Of clsFont)
     Public maxFonts As Integer = Integer.MaxValue
@@ -46,7 +46,7 @@ Public Class clsFonts
         installMidaNors = True
         For Each mFont As clsFont In Me
             For Each fName As String In mFont.MidaNorNames
-                If AddFontResourceEx(myUserAppDataPath & "\" & fName, FR_NOT_ENUM, 0) = 0 Then installMidaNors = False
+                If AddFontResourceEx(myUserAppDataPath & "\" & fName, FR_NOT_ENUM, IntPtr.Zero) = 0 Then installMidaNors = False
             Next
         Next
     End Function
@@ -59,7 +59,7 @@ Public Class clsFonts
         uninstallMidaNors = True
         For Each mFont As clsFont In fonts
             For Each fName As String In mFont.MidaNorNames
-                If RemoveFontResourceEx(myUserAppDataPath & "\" & fName, FR_NOT_ENUM, 0) = 0 Then uninstallMidaNors = False
+                If RemoveFontResourceEx(myUserAppDataPath & "\" & fName, FR_NOT_ENUM, IntPtr.Zero) = 0 Then uninstallMidaNors = False
             Next
         Next
     End Function

@@ -30,20 +30,20 @@ Public Class clsParNode
                     pNode = setNode
                     rPrXPath = String.Empty
                 Else                                         ' empty or field code, no rPr found - add one if possible
-                    ' The new w:rPr is placed before the text (or instrText below), which keeps it
-                    ' ahead of the content. When neither exists, pNode stays Nothing and every
-                    ' later add does nothing.
+                    ' The new w:rPr is placed in the text's (or instrText's below) own parent, right
+                    ' before it, which keeps it ahead of the content. When neither exists, pNode
+                    ' stays Nothing and every later add does nothing.
                     workEl1 = TryCast(setNode.SelectSingleNode(".//w:t", nsmgr), XmlElement)
                     If workEl1 IsNot Nothing Then
                         workEl2 = setNode.OwnerDocument.CreateElement("rPr", nsmgr.LookupNamespace("w"))
                         workEl2.Prefix = "w"
-                        pNode = setNode.InsertBefore(workEl2, workEl1)
+                        pNode = workEl1.ParentNode.InsertBefore(workEl2, workEl1)
                     Else
                         workEl1 = TryCast(setNode.SelectSingleNode(".//w:instrText", nsmgr), XmlElement)
                         If workEl1 IsNot Nothing Then
                             workEl2 = setNode.OwnerDocument.CreateElement("rPr", nsmgr.LookupNamespace("w"))
                             workEl2.Prefix = "w"
-                            pNode = setNode.InsertBefore(workEl2, workEl1)
+                            pNode = workEl1.ParentNode.InsertBefore(workEl2, workEl1)
                         End If
                     End If
                 End If

@@ -380,7 +380,7 @@ Public Class clsRPr
             attr.Value = value
 
             'remove all theme attributes if there are
-            For Each attrTheme As XmlAttribute In colorNode.SelectNodes(".//@w:themeColor | .//@w:themeTint | .//@w:themeShade", nsmgr)
+            For Each attrTheme As XmlAttribute In colorNode.SelectNodes(".//@w:themeColor | .//@w:themeTint | .//@w:themeShade", nsmgr).Cast(Of XmlAttribute)().ToList()
                 attrTheme.OwnerElement.Attributes.Remove(attrTheme)
             Next
 
@@ -540,6 +540,7 @@ Public Class clsStyle
             Return cFontName
         End Get
         Set(ByVal value As String)
+            cFontName = value
             Try
                 If fontNode IsNot Nothing Then
                     fontNode.Attributes.GetNamedItem("wx:val").Value = value
