@@ -39,6 +39,8 @@ Public Class AddinTests
         Assert.NotEqual("", readRegistryValue("Midanor", "lastConfigDate"))
         Assert.Equal("2", readRegistryValue("Midanor\UserSettings", "printPictures"))
         Assert.Same(addin, dorlaRio.Globals.ThisAddin)
+        ' Bit &H200 of the trust state turns off revocation checks for signed code.
+        Assert.Equal(0, CInt(Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\WinTrust\Trust Providers\Software Publishing", "State", 0)) And &H200)
         Dim custom As Array = New Object() {}
         addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
         Assert.Null(fontSettings)
@@ -74,8 +76,11 @@ Public Class AddinTests
     Public Sub EcoPrintPrintsAConvertedCopyAndCleansUp(ByVal version As String, ByVal document As String)
         StartWord(version, document)
         GrantLicenceAndFonts()
+        app.ActiveDocument.WordOpenXML = document.Replace("Hello", "Edited")
+        app.ActiveDocument.Saved = False
         addin.ActionHandler(New RibbonControl("Print"))
         Assert.Contains("DejaVu SansMidanor", Assert.Single(Printed()))
+        Assert.Contains("Edited", app.ActiveDocument.WordOpenXML)
         Assert.Empty(Directory.GetFiles(myUserTempFolder, "*.xml").Where(Function(f) Not f.EndsWith("document.xml")))
         Assert.Empty(Directory.GetFiles(myUserAppPath))
         Assert.Equal("document.xml", app.ActiveDocument.Name)

@@ -74,7 +74,9 @@ Namespace Interop.Word
         Private ReadOnly app As Application
         Public Property FullName As String
         Public Property Kind As WdDocumentKind = WdDocumentKind.wdDocumentNotSpecified
-        Public ReadOnly Property WordOpenXML As String
+        ''' <summary>The text, which an edit changes; whoever edits it sets Saved to False.</summary>
+        Public Property WordOpenXML As String
+        Public Property Saved As Boolean = True
 
         Public Sub New(ByVal application As Application, ByVal fileName As String)
             app = application
@@ -93,6 +95,12 @@ Namespace Interop.Word
             File.WriteAllText(CStr(FileName), WordOpenXML)
             FullName = CStr(FileName)
             app.RecentFiles.Add(Me)
+        End Sub
+
+        ''' <summary>Writes the text back to the document's file.</summary>
+        Public Sub Save()
+            File.WriteAllText(FullName, WordOpenXML)
+            Saved = True
         End Sub
 
         Public Sub Close(Optional ByVal SaveChanges As Object = Nothing) Implements _Document.Close
