@@ -8,7 +8,7 @@ Namespace UI2003
             For Each existing As CommandBar In app.CommandBars
                 If existing.Name = MSGTITLE Then bar = existing
             Next
-            If bar Is Nothing Then bar = CType(app.CommandBars, _CommandBars).Add(MSGTITLE, Temporary:=True)
+            If bar Is Nothing Then bar = app.CommandBars.Add(MSGTITLE, Temporary:=True)
             bar.Visible = True
         End Sub
 

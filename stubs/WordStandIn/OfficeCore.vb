@@ -6,20 +6,12 @@ Namespace Microsoft.Office.Core
         msoControlButton = 1
     End Enum
 
-    Public Interface _CommandBars
-        Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBar
-        Function GetLabelMso(ByVal idMso As String) As String
-        Function GetScreentipMso(ByVal idMso As String) As String
-        Function GetSupertipMso(ByVal idMso As String) As String
-        Sub ExecuteMso(ByVal idMso As String)
-    End Interface
-
     ''' <summary>
     ''' The host's command bars and built-in commands. A built-in command that the host knows is
     ''' handed to the action that the host sets; texts come from the host's own table.
     ''' </summary>
     Public Class CommandBars
-        Implements _CommandBars, IEnumerable
+        Implements IEnumerable
 
         ''' <summary>Label, screentip and supertip of each built-in command.</summary>
         Private Shared ReadOnly texts As New Dictionary(Of String, String()) From {
@@ -36,7 +28,7 @@ Namespace Microsoft.Office.Core
             runBuiltIn = builtInCommand
         End Sub
 
-        Public Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBar Implements _CommandBars.Add
+        Public Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBar
             Dim bar As New CommandBar() With {.Name = CStr(Name)}
             bars.Add(bar)
             Return bar
@@ -47,19 +39,19 @@ Namespace Microsoft.Office.Core
             Return idMso
         End Function
 
-        Public Function GetLabelMso(ByVal idMso As String) As String Implements _CommandBars.GetLabelMso
+        Public Function GetLabelMso(ByVal idMso As String) As String
             Return Text(idMso, 0)
         End Function
 
-        Public Function GetScreentipMso(ByVal idMso As String) As String Implements _CommandBars.GetScreentipMso
+        Public Function GetScreentipMso(ByVal idMso As String) As String
             Return Text(idMso, 1)
         End Function
 
-        Public Function GetSupertipMso(ByVal idMso As String) As String Implements _CommandBars.GetSupertipMso
+        Public Function GetSupertipMso(ByVal idMso As String) As String
             Return Text(idMso, 2)
         End Function
 
-        Public Sub ExecuteMso(ByVal idMso As String) Implements _CommandBars.ExecuteMso
+        Public Sub ExecuteMso(ByVal idMso As String)
             runBuiltIn(idMso)
         End Sub
 
