@@ -30,20 +30,20 @@ Partial Public Class Connect
     Private Sub PrintEco(ByVal withDialog As Boolean)
         Dim converted As String = Nothing
         Try
-            temperarelyFile = Guid.NewGuid().ToString("N") & ".xml"
+            temporaryFile = Guid.NewGuid().ToString("N") & ".xml"
             If withDialog AndAlso wordApp.Dialogs(Interop.Word.WdWordDialog.wdDialogFilePrintSetup).Show() <> -1 Then Return
             If wordApp.Visible Then lockUnlockWindow(False)
 
             If Val(wordApp.Version) < 12 Then
                 If saveAsXML() Then
-                    converted = processXML(File.ReadAllText(myUserAppPath & "\" & temperarelyFile), myUserTempFolder & "\" & temperarelyFile)
-                    File.Delete(myUserAppPath & "\" & temperarelyFile)
+                    converted = processXML(File.ReadAllText(myUserAppPath & "\" & temporaryFile), myUserTempFolder & "\" & temporaryFile)
+                    File.Delete(myUserAppPath & "\" & temporaryFile)
                 End If
             Else
-                converted = processXML2007(wordApp.ActiveDocument.WordOpenXML, myUserTempFolder & "\" & temperarelyFile)
+                converted = processXML2007(wordApp.ActiveDocument.WordOpenXML, myUserTempFolder & "\" & temporaryFile)
             End If
 
-            If Not converted Is Nothing Then printTheXMLdoc(myUserTempFolder & "\" & temperarelyFile)
+            If Not converted Is Nothing Then printTheXMLdoc(myUserTempFolder & "\" & temporaryFile)
         Catch ex As Exception
             MessageBox.Show(ex.Message & ControlChars.CrLf & ControlChars.CrLf & ex.StackTrace, "Midanor")
         Finally

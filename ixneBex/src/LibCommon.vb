@@ -521,13 +521,13 @@ Public Module LibCommon
                 ' that starts with "pStyle".
                 If checkNode.LocalName.ToUpper() = "P" Then
                     processStyle = normalStyle
-                    checkSizesprocessStyle()
+                    checkSizesProcessStyle()
                 ElseIf checkNode.LocalName.IndexOf("pStyle") = 0 Then
                     pStyle = oXMLDOC.SelectSingleNode("//w:styles/w:style[@w:styleId='" & checkNode.Attributes.GetNamedItem("w:val").Value & "']", nsmgr)
                     If Not pStyle Is Nothing Then
                         processStyle = New clsStyle(pStyle)
                     End If
-                    checkSizesprocessStyle()
+                    checkSizesProcessStyle()
                 ElseIf checkNode.LocalName = "t" Then
                     processPar = New clsParNode(checkNode.ParentNode)
                 ElseIf checkNode.LocalName = "instrText" Then
@@ -1110,7 +1110,7 @@ Public Module LibCommon
     ''' sz has to be filled before kerning and the complex-script size, which copy it. Same
     ''' fallbacks as in processXML and getNormalStyle.
     ''' </summary>
-    Private Sub checkSizesprocessStyle()
+    Private Sub checkSizesProcessStyle()
         If processStyle.sizeSz = 0 Then processStyle.sizeSz = normalStyleSize
         If processStyle.sizeKern = 0 Then processStyle.sizeKern = processStyle.sizeSz
         If processStyle.sizeSzcs = 0 Then processStyle.sizeSzcs = processStyle.sizeSz
@@ -1808,9 +1808,9 @@ Public Module LibCommon
 
     Public Sub checkForFontUpdates()
         Try
-            Dim mcList As clsUpdateManager = New clsUpdateManager()
-            mcList.getFileSystemUpdates()
-            mcList = Nothing
+            Dim updateManager As clsUpdateManager = New clsUpdateManager()
+            updateManager.getFileSystemUpdates()
+            updateManager = Nothing
         Catch
         End Try
     End Sub
@@ -2139,7 +2139,7 @@ Public Module LibCommon
     Public Function processFontUpdate(Optional ByVal getRemoteUpdates As Boolean = False) As String
         Dim result As String = ""
         Dim lastUpdate As Integer
-        Dim updateStatusText As String = ""
+        Dim packageFileName As String = ""
         Dim mFont As clsFont
         Dim newFontLib As clsFont
         Try
@@ -2153,13 +2153,13 @@ Public Module LibCommon
                             ' The package name is moduleID, an underscore and the next update
                             ' number in three digits. Example: last update 3 gives moduleID &
                             ' "_004", the form getLatestModuleNumber reads back.
-                            updateStatusText = FontIO.getHttpFontPackage(mFont.moduleID & Format((lastUpdate + 1), "_0##"), myCommonAppPath)
+                            packageFileName = FontIO.getHttpFontPackage(mFont.moduleID & Format((lastUpdate + 1), "_0##"), myCommonAppPath)
                         End If
 
-                        ' Without getRemoteUpdates, updateStatusText stays empty and no font is
+                        ' Without getRemoteUpdates, packageFileName stays empty and no font is
                         ' updated.
-                        If (File.Exists(myCommonAppPath & "\" & updateStatusText)) Then
-                            newFontLib = addNewFont(mFont.moduleID, FontIO.DeCompressFile(myCommonAppPath & "\" & updateStatusText, myUserAppDataPath, True), False)
+                        If (File.Exists(myCommonAppPath & "\" & packageFileName)) Then
+                            newFontLib = addNewFont(mFont.moduleID, FontIO.DeCompressFile(myCommonAppPath & "\" & packageFileName, myUserAppDataPath, True), False)
 
                             If Not newFontLib Is Nothing Then
                                 result = result & ";" & newFontLib.fontName
@@ -2171,7 +2171,7 @@ Public Module LibCommon
                             End If
                         End If
                     End If
-                    updateStatusText = ""
+                    packageFileName = ""
                 Next
 
             End If
@@ -2196,15 +2196,15 @@ Public Module LibCommon
     Friend Function getLatestModuleNumber(ByVal lookForModuleName As String) As Integer
         getLatestModuleNumber = 0
         Dim lList() As String
-        Dim myDTXT As String = ""
+        Dim updateNumberText As String = ""
         ' Reads the three characters after the first underscore as the update number. Example:
         ' moduleID & "_007.zip" gives 7. Non-numeric values are ignored, and no match returns 0.
         lList = Directory.GetFiles(myCommonAppPath, lookForModuleName & "????.zip")
         For Each mStr As String In lList
             If mStr.IndexOf("_") > 0 Then
-                myDTXT = mStr.Substring(mStr.IndexOf("_") + 1, 3)
-                If IsNumeric(myDTXT) Then
-                    If Convert.ToInt16(myDTXT) > getLatestModuleNumber Then getLatestModuleNumber = Convert.ToInt16(myDTXT)
+                updateNumberText = mStr.Substring(mStr.IndexOf("_") + 1, 3)
+                If IsNumeric(updateNumberText) Then
+                    If Convert.ToInt16(updateNumberText) > getLatestModuleNumber Then getLatestModuleNumber = Convert.ToInt16(updateNumberText)
                 End If
             End If
         Next

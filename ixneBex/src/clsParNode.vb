@@ -52,15 +52,15 @@ Public Class clsParNode
             szNode = setNode.SelectSingleNode(".//" & rPrXPath & "w:sz", nsmgr)
             szcsNode = setNode.SelectSingleNode(".//" & rPrXPath & "w:sz-cs", nsmgr)
 
-            ' pNode must already be set here, because adColorNode appends the new w:color to it.
+            ' pNode must already be set here, because addColorNode appends the new w:color to it.
             If fontSettings.convertColorToBlack Then
                 colorNode = setNode.SelectSingleNode(".//" & rPrXPath & "w:color", nsmgr)
                 If colorNode Is Nothing Then
-                    colorNode = adColorNode()
+                    colorNode = addColorNode()
                 End If
 
                 ' Any existing colour value is overwritten with "auto". The setter does nothing
-                ' when adColorNode returned Nothing.
+                ' when addColorNode returned Nothing.
                 fontColor = "auto"
             End If
 
@@ -101,8 +101,8 @@ Public Class clsParNode
                     If processStyle.fontName.ToUpper = mF.fontName.ToUpper AndAlso mF.Disabled = False Then
                         If szVal >= mF.MinSize AndAlso szVal <= mF.MaxSize Then
 
-                            ad_rFontNode(mF.MidaNorName)
-                            ad_FontNode(mF.MidaNorName)
+                            addRFontNode(mF.MidaNorName)
+                            addFontNode(mF.MidaNorName)
                         End If
                         Exit For
                     End If
@@ -136,7 +136,7 @@ Public Class clsParNode
                             fontNameFareast = mF.MidaNorName
                             ' Adds the wx:font element that was missing, so both font declarations
                             ' carry the replacement.
-                            ad_FontNode(mF.MidaNorName)
+                            addFontNode(mF.MidaNorName)
                         End If
                         Exit For
                     End If
@@ -147,7 +147,7 @@ Public Class clsParNode
                         If szVal >= mF.MinSize AndAlso szVal <= mF.MaxSize Then
                             ' Adds a w:rFonts element with all four script attributes, then
                             ' rewrites the existing wx:font value.
-                            ad_rFontNode(mF.MidaNorName)
+                            addRFontNode(mF.MidaNorName)
                             fontName = mF.MidaNorName
                         End If
                         Exit For
@@ -165,7 +165,7 @@ Public Class clsParNode
     ''' Always appends a new w:rFonts. It does not update the one cached in rFontNode, and it does
     ''' nothing when there is no pNode.
     ''' </summary>
-    Private Sub ad_rFontNode(MidaNorName As String)
+    Private Sub addRFontNode(MidaNorName As String)
         Dim workEl1 As XmlElement = Nothing
         Dim workAttr As XmlAttribute = Nothing
         Try
@@ -202,7 +202,7 @@ Public Class clsParNode
         End Try
     End Sub
 
-    Private Sub ad_FontNode(MidaNorName As String)
+    Private Sub addFontNode(MidaNorName As String)
         Dim workEl1 As XmlElement = Nothing
         Dim workAttr As XmlAttribute = Nothing
         Try
@@ -229,7 +229,7 @@ Public Class clsParNode
     ''' <summary>
     ''' Returns Nothing when there is no pNode. A new element already carries "auto".
     ''' </summary>
-    Private Function adColorNode() As XmlNode
+    Private Function addColorNode() As XmlNode
         Dim workEl1 As XmlElement = Nothing
         Dim workAttr As XmlAttribute = Nothing
         Try

@@ -39,7 +39,7 @@ Partial Public Class Installer1
         Try
             Dim cert As Stream = Nothing
             Dim certData As Byte() = Nothing
-            Dim certdata2 As Byte() = Nothing
+            Dim certData2 As Byte() = Nothing
             Dim store As X509Certificates.X509Store = Nothing
 
             'Copy midanor2011 cert from resource
@@ -49,13 +49,13 @@ Partial Public Class Installer1
             cert.Close()
             'Copy midanor2012 cert from resource
             cert = [Assembly].GetExecutingAssembly().GetManifestResourceStream("privoLin.Midanor2012.cer")
-            certdata2 = New Byte(CInt(cert.Length) - 1) {}
-            cert.Read(certdata2, 0, Convert.ToInt32(cert.Length))
+            certData2 = New Byte(CInt(cert.Length) - 1) {}
+            cert.Read(certData2, 0, Convert.ToInt32(cert.Length))
             cert.Close()
             store = New X509Certificates.X509Store(X509Certificates.StoreName.TrustedPublisher, X509Certificates.StoreLocation.LocalMachine)
             store.Open(X509Certificates.OpenFlags.ReadWrite)
             store.Add(New X509Certificates.X509Certificate2(certData))
-            store.Add(New X509Certificates.X509Certificate2(certdata2))
+            store.Add(New X509Certificates.X509Certificate2(certData2))
             store.Close()
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -63,12 +63,12 @@ Partial Public Class Installer1
 
         Try
             Dim fi As New IO.FileInfo(Me.Context.Parameters("assemblypath"))
-            Dim midanorDic As IO.DirectoryInfo = fi.Directory
+            Dim midanorDir As IO.DirectoryInfo = fi.Directory
             Dim ecosoft As New IO.DirectoryInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\Midanor")
             If ecosoft.Exists = True Then ecosoft.Delete(True)
             'copy data to common
             checkDirDataExist(ecosoft.FullName)
-            DeCompressFile(midanorDic.FullName + "\MidanorData.zip", ecosoft.FullName, True)
+            DeCompressFile(midanorDir.FullName + "\MidanorData.zip", ecosoft.FullName, True)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
